@@ -64,4 +64,13 @@ Public Class MilaVoTests
             WebRequest.DefaultWebProxy = proxy
         End Try
     End Sub
+
+    <Test>
+    Public Sub TestPageSendsTheSeededBill()
+        Dim last = LastSMS()
+        Using response = CType(WebRequest.Create("http://127.0.0.1:8080/TestPage.aspx").GetResponse(), HttpWebResponse)
+            Assert.That(response.StatusCode, [Is].EqualTo(HttpStatusCode.OK))
+        End Using
+        Assert.That(LoggedSince(last), Does.Match("^Asha Menon\|9840012345\|ravi\|4\|2\|" & Thanks & "2014-07-16\..*\|Sent \d+ to 9840012345$"))
+    End Sub
 End Class
